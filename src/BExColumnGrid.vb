@@ -316,12 +316,12 @@ Public Class BExColumnGrid
                 ' RegGetValue returns its last argument when nothing is stored. Only a real value
                 ' replaces the default, and ParseType converts it to the column's type.
                 If tval <> "--/\--" Then
-                    cDCO.DefaultValue = BExTypeConversions.ParseType(cDCO.DataType, tval)
+                    cDCO.DefaultValue = BExDTA2XMLDoc.ParseType(cDCO.DataType, tval)
                 End If
             Else
                 Dim tval As String = BExControls.BExBCRegSetGet.RegGetValue(BExTrace.APPPrefix, iEl.GetAttribute("SETGETID"), BExControls.BExControlsConst.EnumRegMode.getIfDefaultNotSet, "--/\--")
                 If tval <> "--/\--" Then
-                    cDCO.DefaultValue = BExTypeConversions.ParseType(cDCO.DataType, tval)
+                    cDCO.DefaultValue = BExDTA2XMLDoc.ParseType(cDCO.DataType, tval)
                 End If
             End If
         End If

@@ -1,6 +1,7 @@
 Imports System
 Imports System.Xml
 
+Namespace Global
 ''' <exclude />
 Public Interface IBExBCXPathBoundControl
    ''' <summary>
@@ -10,6 +11,7 @@ Public Interface IBExBCXPathBoundControl
    Sub SetXPathWithFullNode(ByVal lMyNode As XmlNode)
 
    Property XPathNSMgr() As XmlNamespaceManager
+   Property XPath() As String
    Sub XPathSetXPath(ByVal iXPath As String, ByVal iDataRootNode As XmlElement, ByVal iDataNSMgr As XmlNamespaceManager)
    Sub XPathSetXPathRetrieving(ByVal iXPath As String, ByVal iDataRootNode As XmlElement, ByVal iDataNSMgr As XmlNamespaceManager)
    Sub XPathSetXPathData(ByVal iDataRootNode As XmlElement, ByVal iDataNSMgr As XmlNamespaceManager, Optional ByVal iRetrieve As Boolean = False, Optional ByVal iRegistryGet As Boolean = False)
@@ -17,3 +19,4 @@ Public Interface IBExBCXPathBoundControl
    Sub XPathCommitValue()
 
 End Interface
+End Namespace

@@ -123,7 +123,7 @@ Public Class BExConfigurableControl
                     Me.SetTextFromBackend(lNewControl, lXMLNode)
 
                     ' Controls without a name get a generated "ABC"-prefixed name.
-                    If lNewControl.Name Is Nothing Then
+                    If String.IsNullOrEmpty(lNewControl.Name) Then
                         lNewControl.Name = "ABC" & BExGUID.GetGuid25
                     End If
                     If iParentControl Is Me Then
@@ -527,11 +527,10 @@ Public Class BExConfigurableControl
 
         'fill values
         icmb.Items.Clear()
-        Dim lEnumerator As System.Xml.XmlNode
         Dim lValueHelpEntryAttributes As System.Xml.XmlElement
         Dim lValueKey As String
 
-        Dim lType As String = BExXMLServices.BExXMLShared.ParseAttrStringVal(lEnumerator, "@type", "DropDown")
+        Dim lType As String = BExXMLServices.BExXMLShared.ParseAttrStringVal(iNode, "@type", "DropDown")
         Select Case lType.ToLower
             Case "dropdown", "combo"
                 icmb.DropDownStyle = ComboBoxStyle.DropDown
@@ -554,7 +553,7 @@ Public Class BExConfigurableControl
                     If lValueKey = lTextValue Then
                         lTextIndex = icmb.Items.IndexOf(lValueKey)
                     End If
-                    If BExXMLServices.BExXMLShared.ParseAttrBoolVal(lEnumerator, cATTR_DEFAULT, False) Then
+                    If BExXMLServices.BExXMLShared.ParseAttrBoolVal(lValueHelpEntryAttributes, cATTR_DEFAULT, False) Then
                         lTextDefaultIndex = icmb.Items.IndexOf(lValueKey)
                     End If
                 End If

@@ -37,7 +37,7 @@ Namespace BExControls.BExBCXPath
                 oNSMGR = Value
             End Set
         End Property
-        Public Property XPath() As String
+        Public Property XPath() As String Implements IBExBCXPathBoundControl.XPath
             Get
                 Return oXPATH
             End Get

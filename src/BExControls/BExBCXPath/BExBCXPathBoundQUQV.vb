@@ -224,7 +224,7 @@ Public Class BExBCXPathBoundQUQV
         End Set
     End Property
 
-    Public Property XPath() As String
+    Public Property XPath() As String Implements Global.IBExBCXPathBoundControl.XPath
         Get
             Return Me.oXPATH
         End Get

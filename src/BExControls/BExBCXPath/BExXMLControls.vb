@@ -41,7 +41,7 @@ Namespace BExControls.BExBCXPath
             End Get
         End Property
 
-        Public Property XPath() As String
+        Public Property XPath() As String Implements IBExBCXPathBoundControl.XPath
             Set(ByVal Value As String)
                 oXPATH = Value
             End Set
@@ -188,7 +188,7 @@ Namespace BExControls.BExBCXPath
             End Get
         End Property
 
-        Public Property XPath() As String
+        Public Property XPath() As String Implements IBExBCXPathBoundControl.XPath
             Set(ByVal Value As String)
                 oXPATH = Value
             End Set
@@ -276,6 +276,107 @@ Namespace BExControls.BExBCXPath
             If Not oRootNode Is Nothing AndAlso oXPATH <> String.Empty Then
                 ' Writes even when Checked has not changed since binding, which the event handler
                 ' alone would not do.
+                BExXMLShared.SetXPATHCreating(oRootNode, oNSMGR, oXPATH, HelperFunctions.IIfString(Me.Checked, "X", ""))
+            End If
+        End Sub
+
+#End Region
+
+    End Class
+#End Region
+
+#Region "CheckBox"
+
+    ''' <summary>
+    ''' CheckBox that can bound to an xml node
+    ''' binds to a single value
+    ''' </summary>
+    ''' <remarks>An XPath defines the bound node, if it does not exist it is created
+    ''' the path can be condition-based</remarks>
+    Public Class BExBCXPathBoundCheckBox
+        Inherits CheckBox
+        Implements IBExBCXPathBoundControl
+
+#Region "Members"
+        Protected oRootNode As XmlElement
+        Protected oNSMGR As XmlNamespaceManager
+        Protected oXPATH As String = ""
+        Private mMyNode As XmlNode
+#End Region
+
+#Region "Interface Implementations"
+        Public Property XPathRootNode() As XmlElement
+            Set(ByVal Value As XmlElement)
+                oRootNode = Value
+            End Set
+            Get
+                Return oRootNode
+            End Get
+        End Property
+
+        Public Property XPathNSMgr() As XmlNamespaceManager Implements IBExBCXPathBoundControl.XPathNSMgr
+            Set(ByVal Value As XmlNamespaceManager)
+                oNSMGR = Value
+            End Set
+            Get
+                Return oNSMGR
+            End Get
+        End Property
+
+        Public Property XPath() As String Implements IBExBCXPathBoundControl.XPath
+            Set(ByVal Value As String)
+                oXPATH = Value
+            End Set
+            Get
+                Return oXPATH
+            End Get
+        End Property
+
+        Public Sub SetXPathWithFullNode(ByVal lMyNOde As System.Xml.XmlNode) Implements IBExBCXPathBoundControl.SetXPathWithFullNode
+            mMyNode = lMyNOde
+        End Sub
+
+        Public Sub XPathSetXPath(ByVal iXPath As String, ByVal iRootNode As System.Xml.XmlElement, ByVal iNSMGR As System.Xml.XmlNamespaceManager) Implements IBExBCXPathBoundControl.XPathSetXPath
+            XPathNSMgr = iNSMGR
+            XPathRootNode = iRootNode
+            XPath = iXPath
+        End Sub
+
+        Public Sub XPathSetXPathRetrieving(ByVal iXPath As String, ByVal iRootNode As System.Xml.XmlElement, ByVal iNSMGR As System.Xml.XmlNamespaceManager) Implements IBExBCXPathBoundControl.XPathSetXPathRetrieving
+            XPathSetXPath(iXPath, iRootNode, iNSMGR)
+            XPathRetrieveValue()
+        End Sub
+
+        Public Sub XPathSetXPathData(ByVal iRootNode As System.Xml.XmlElement, ByVal iNSMGR As System.Xml.XmlNamespaceManager, Optional ByVal iRetrieving As Boolean = False, Optional ByVal iRegistryGet As Boolean = False) Implements IBExBCXPathBoundControl.XPathSetXPathData
+            XPathRootNode = iRootNode
+            XPathNSMgr = iNSMGR
+            If iRetrieving Then XPathRetrieveValue(iRegistryGet)
+        End Sub
+
+        ''' <summary>
+        ''' sets the Value of the bound node, "X" when checked and "" when not
+        ''' </summary>
+        Protected Sub OnEvent_CheckedChanged(ByVal iSender As Object, ByVal e As EventArgs) Handles Me.CheckedChanged
+            If Not oRootNode Is Nothing AndAlso oXPATH <> String.Empty Then
+                BExXMLShared.SetXPATHCreating(oRootNode, oNSMGR, oXPATH, HelperFunctions.IIfString(Me.Checked, "X", ""))
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' retrieves the Value of the bound node; a missing node leaves Checked as it was
+        ''' </summary>
+        Private Sub XPathRetrieveValue(Optional ByVal iRegistryGet As Boolean = False) Implements IBExBCXPathBoundControl.XPathRetrieveValue
+            Dim lMyValue As Object = BExXMLShared.GetXPATHValueOrDBNULL(oRootNode, oNSMGR, oXPATH)
+            If Not lMyValue Is DBNull.Value Then
+                Me.Checked = BExTypeConversions.StringToBool(CStr(lMyValue))
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' sets the Value of the bound node, the node is created if it does not exist
+        ''' </summary>
+        Private Sub XPathCommitValue() Implements IBExBCXPathBoundControl.XPathCommitValue
+            If Not oRootNode Is Nothing AndAlso oXPATH <> String.Empty Then
                 BExXMLShared.SetXPATHCreating(oRootNode, oNSMGR, oXPATH, HelperFunctions.IIfString(Me.Checked, "X", ""))
             End If
         End Sub
