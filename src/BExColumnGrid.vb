@@ -358,17 +358,18 @@ Public Class BExColumnGrid
         End If
         If e.Action = DataRowAction.Add Then
             If (mNumbercol) Then
-                ' The default is set one ahead of the number given to this row, so the next row
-                ' added through the grid already shows the following number. For example, a
-                ' VisibleRowCount() of 3 gives a default of 5, and this row gets 4.
-                mdcoNumberCol.DefaultValue = VisibleRowCount() + 2
+                ' The row just added is already counted. The default is set one ahead of the
+                ' number given to this row, so the next row added through the grid already shows
+                ' the following number. For example, a VisibleRowCount() of 4 gives a default of 5,
+                ' and this row gets 4.
+                mdcoNumberCol.DefaultValue = VisibleRowCount() + 1
                 BExTrace.WriteLine("Action Add: Set Default to " & CType(mdcoNumberCol.DefaultValue, Integer).ToString())
-                e.Row(cNumberColName) = VisibleRowCount() + 1
+                e.Row(cNumberColName) = VisibleRowCount()
                 BExTrace.WriteLine("Action Add: Set Col to " & CType(e.Row(cNumberColName), Integer).ToString())
             End If
-            ' Row cap: once the visible count reaches MAXROW, the row just added is deleted again.
+            ' Row cap: once the visible count passes MAXROW, the row just added is deleted again.
             ' That raises RowDeleted, which renumbers before the call below.
-            If mMaxRows > 0 AndAlso VisibleRowCount() >= mMaxRows Then
+            If mMaxRows > 0 AndAlso VisibleRowCount() > mMaxRows Then
                 Try
                     BExTrace.WriteLine("RowChanged:Add: Pre Deleteline")
                     e.Row.Delete()

@@ -46,7 +46,7 @@ Public Class BExConfigurableControl
         Dim lNewControl As System.Windows.Forms.Control
         ' Removes the existing content so that a repeated call rebuilds the layout instead of
         ' appending to it.
-        While Me.PictureBox1.Controls.Count > 0
+        While iParentControl Is Nothing AndAlso Me.PictureBox1.Controls.Count > 0
             Me.PictureBox1.Controls.RemoveAt(0)
         End While
         ' Without an explicit parent, new controls go into PictureBox1, not into the user control.

@@ -102,9 +102,6 @@ Public Class BExDataGridStyleComboBox : Inherits DataGridColumnStyle
         End Get
     End Property
 
-    ''' <summary>
-    ''' The caption of the entry with the cell's key, or the cell's text.
-    ''' </summary>
     Private Function DisplayText(ByVal iValue As Object) As String
         Dim lValue As String = iValue & ""
         If IsKeyed Then
@@ -185,8 +182,15 @@ Public Class BExDataGridStyleComboBox : Inherits DataGridColumnStyle
     End Sub
 
     Protected Overloads Overrides Sub Paint(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal alignToRight As Boolean)
-        g.FillRectangle(SystemBrushes.Window, bounds)
-        g.DrawString(DisplayText(GetColumnValueAtRow(source, rowNum)), DataGridTableStyle.DataGrid.Font, SystemBrushes.WindowText, RectangleF.op_Implicit(bounds))
+        Paint(g, bounds, source, rowNum, SystemBrushes.Window, SystemBrushes.WindowText, alignToRight)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the caption of the entry with the cell's key, or the cell's text.
+    ''' </summary>
+    Protected Overloads Overrides Sub Paint(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal backBrush As Brush, ByVal foreBrush As Brush, ByVal alignToRight As Boolean)
+        g.FillRectangle(backBrush, bounds)
+        g.DrawString(DisplayText(GetColumnValueAtRow(source, rowNum)), DataGridTableStyle.DataGrid.Font, foreBrush, RectangleF.op_Implicit(bounds))
     End Sub
 End Class
 

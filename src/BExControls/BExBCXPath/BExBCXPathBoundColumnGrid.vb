@@ -68,6 +68,10 @@ Public Class BExBCXPathBoundColumnGrid
     Private Sub XPathRetrieveValue(Optional ByVal iRegistryGet As Boolean = False) Implements IBExBCXPathBoundControl.XPathRetrieveValue
         If oRootNode Is Nothing Then Exit Sub
         BExDTA2XMLDoc.XMLDoc2DataTable(oRootNode, DataTable, oNSMGR)
+        ' Bound anew, the grid shows the rows just loaded; Mono's DataGrid keeps the row count
+        ' it had when it was bound.
+        DataGrid1.DataSource = Nothing
+        DataGrid1.DataSource = DataTable
     End Sub
 
     ''' <summary>
