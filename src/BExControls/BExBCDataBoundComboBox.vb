@@ -40,6 +40,8 @@ Public Class BExBCDataBoundComboBox
             mSettingText = True
             Try
                 SelectedIndex = lIndex
+                ' A bound list moves back to its current row on the first -1; the second one holds.
+                If lIndex = -1 Then SelectedIndex = -1
             Finally
                 mSettingText = False
             End Try
