@@ -68,7 +68,9 @@ Public Class BExDataGridStyleF4Help : Inherits BExDataGridStyleBCTextBox
 
     Public Sub SetFocus() Implements BExColumnGrid.IFocusCell.SetFocus
         If F4DialogRequest Is Nothing OrElse mSource Is Nothing Then Exit Sub
-        Dim lValue As String = F4DialogRequest.Invoke(TextBox.Text, TextBox.FindForm)
+        Dim lValue As String = TextBox.Text
+        If lValue = NullText Then lValue = ""
+        lValue = F4DialogRequest.Invoke(lValue, TextBox.FindForm)
         TextBox.Text = lValue
         SetColumnValueAtRow(mSource, mRowNum, lValue)
     End Sub
