@@ -56,7 +56,11 @@ Public Class InputControlTests
         Assert.True(CType(lPanel.Find("b2"), RadioButton).Checked)
 
         CType(lPanel.Find("d"), CheckBox).Checked = False
-        CType(lPanel.Find("a2"), RadioButton).Checked = True
+        Using lForm As New Form
+            lForm.Controls.Add(lPanel.Control)
+            lForm.Show()
+            CType(lPanel.Find("a2"), RadioButton).PerformClick()
+        End Using
         Assert.True(lPanel.Control.ValidateInput())
         Assert.Equal("<doc d="""" b2=""X"" c=""X"" a1="""" a2=""X"" b1="""" />", lPanel.Data.OuterXml)
     End Sub

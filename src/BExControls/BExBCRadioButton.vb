@@ -24,9 +24,12 @@ Public Class BExBCRadioButton
         End Set
     End Property
 
+    ''' <summary>
+    ''' A click checks a grouped button, whatever the base made of it.
+    ''' </summary>
     Protected Overrides Sub OnClick(ByVal e As EventArgs)
-        If Not AutoCheck Then Checked = True
         MyBase.OnClick(e)
+        If Not AutoCheck Then Checked = True
     End Sub
 
     Protected Overrides Sub OnCheckedChanged(ByVal e As EventArgs)
