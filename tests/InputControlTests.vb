@@ -47,8 +47,8 @@ Public Class InputControlTests
     <Fact>
     Public Sub CheckBoxesAndRadioButtonsKeepXAndTheirGroups()
         Dim lPanel As New Panel("<layout><checkbox NAME='c' XPATH='/doc/@c' DEFAULT='X'/><checkbox NAME='d' XPATH='/doc/@d'/>" &
-                                "<radiobutton NAME='a1' GROUP='a' XPATH='/doc/@a1' DEFAULT='X'/><radiobutton NAME='a2' GROUP='a' XPATH='/doc/@a2'/>" &
-                                "<radiobutton NAME='b1' GROUP='b' XPATH='/doc/@b1'/><radiobutton NAME='b2' GROUP='b' XPATH='/doc/@b2'/></layout>",
+                                "<group><radiobutton NAME='a1' GROUP='a' XPATH='/doc/@a1' DEFAULT='X'/><radiobutton NAME='a2' GROUP='a' XPATH='/doc/@a2'/>" &
+                                "<radiobutton NAME='b1' GROUP='b' XPATH='/doc/@b1'/><radiobutton NAME='b2' GROUP='b' XPATH='/doc/@b2'/></group></layout>",
                                 "<doc d='X' b2='X'/>")
         Assert.True(CType(lPanel.Find("c"), CheckBox).Checked)
         Assert.True(CType(lPanel.Find("d"), CheckBox).Checked)

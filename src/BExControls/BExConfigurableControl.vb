@@ -45,7 +45,7 @@ Public Class BExConfigurableControl
         Dim lXMLNode As System.Xml.XmlElement
         Dim lNewControl As System.Windows.Forms.Control
         ' Removes the existing content so that a repeated call rebuilds the layout instead of
-        ' appending to it.
+        ' appending to it. A group's own call leaves what stands already.
         While iParentControl Is Nothing AndAlso Me.PictureBox1.Controls.Count > 0
             Me.PictureBox1.Controls.RemoveAt(0)
         End While
