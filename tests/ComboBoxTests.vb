@@ -45,6 +45,25 @@ Public Class ComboBoxTests
     End Sub
 
     <Fact>
+    Public Sub HistoryComboBoxWithNothingKeptStartsFromItsDefaultEntry()
+        BExTrace.APPPrefix = "BExTests" & BExGUID.GetGuid25
+        Const cLayout As String = "<panel><historycombobox NAME='Cur' XPATH='/d/@cur' SETGETID='CUR'><valuehelpentry VALUEKEY='EUR' DEFAULT='X'/><valuehelpentry VALUEKEY='USD'/></historycombobox>" &
+            "<historycombobox NAME='Plain' XPATH='/d/@plain'><valuehelpentry VALUEKEY='one'/><valuehelpentry VALUEKEY='two'/></historycombobox>" &
+            "<historycombobox NAME='List' type='dropdownlist' XPATH='/d/@list' SETGETID='LIST'><valuehelpentry VALUEKEY='a'/><valuehelpentry VALUEKEY='b' DEFAULT='X'/></historycombobox></panel>"
+        Dim lFirst As New Panel(cLayout, "<d/>")
+        Assert.Equal("EUR", lFirst.Find("Cur").Text)
+        Assert.Equal("", lFirst.Find("Plain").Text)
+        Assert.Equal("b", lFirst.Find("List").Text)
+        CType(lFirst.Find("Cur"), ComboBox).SelectedIndex = 1
+        Assert.True(lFirst.Control.ValidateInput())
+        Assert.Equal("<d cur=""USD"" plain="""" list=""b"" />", lFirst.Data.OuterXml)
+
+        Dim lCur As ComboBox = New Panel(cLayout, "<d/>").Find("Cur")
+        Assert.Equal("USD", lCur.Text)
+        Assert.Equal(New Object() {"EUR", "USD"}, lCur.Items.Cast(Of Object).ToArray)
+    End Sub
+
+    <Fact>
     Public Sub FillComboBoxValuesSetsStyleDefaultAndKeepsText()
         Dim lNode As New XmlDocument
         lNode.LoadXml("<list type='DropDownList' reset='X'><valuehelpentry VALUEKEY='a'/><valuehelpentry VALUEKEY='b' DEFAULT='X'/></list>")

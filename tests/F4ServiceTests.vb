@@ -22,6 +22,15 @@ Public Class F4ServiceTests
     End Sub
 
     <Fact>
+    Public Sub TextF4WithNoValueStartsEmptyOrFromItsDefault()
+        Dim lPanel As New Panel("<layout><textf4 NAME='u' XPATH='/d/unset/@v'/><textf4 NAME='f' DEFAULT='x' XPATH='/d/@f'/></layout>", "<d/>")
+        Assert.Equal("", lPanel.Find("u").Text)
+        Assert.Equal("x", lPanel.Find("f").Text)
+        Assert.True(lPanel.Control.ValidateInput())
+        Assert.Equal("<d f=""x""><unset v="""" /></d>", lPanel.Data.OuterXml)
+    End Sub
+
+    <Fact>
     Public Sub TextF4JoinsAndSplitsItsWritablePaths()
         Dim lPanel As New Panel("<layout><textf4 NAME='s' XPATHSEPARATOR=';' XPATH1='/doc/a/@v' XPATH2='/doc/b/@v' XPATH2TYPE='READONLY' XPATH3='/doc/c/@v'/></layout>",
                                 "<doc><a v='1'/><b v='2'/><c v='3'/></doc>")

@@ -81,6 +81,28 @@ Public Class InputControlTests
     End Sub
 
     <Fact>
+    Public Sub LayoutPlacesSizesAnchorsAndColoursTheControls()
+        Dim lPicture As String = IO.Path.GetTempFileName
+        Using lBitmap As New Bitmap(4, 3)
+            lBitmap.Save(lPicture)
+        End Using
+        Dim lPanel As New Panel("<panel WIDTH='300' HEIGHT='200' BACKGROUNDCOLOR='#203040' PICTURE='" & lPicture & "'>" &
+                                "<group NAME='g' GROUP='Address' LEFT='10' TOP='60' WIDTH='200' HEIGHT='100' BACKGROUNDCOLOR='#00FF00'>" &
+                                "<label NAME='l' CAPTION='inner' LEFT='5' TOP='20' COLOR='Red' ANCHOR='TR'/></group></panel>", "<d/>")
+        Assert.Equal(ColorTranslator.FromHtml("#203040").ToArgb, lPanel.Control.BackColor.ToArgb)
+        Assert.Equal(New Size(300, 200), lPanel.Control.Size)
+        Assert.Equal(New Size(4, 3), CType(lPanel.Control.Controls(0), PictureBox).Image.Size)
+        Dim lGroup As Control = lPanel.Find("g")
+        Assert.Equal(New Rectangle(10, 60, 200, 100), lGroup.Bounds)
+        Assert.Equal(Color.Lime.ToArgb, lGroup.BackColor.ToArgb)
+        Dim lLabel As Control = lPanel.Find("l")
+        Assert.Same(lGroup, lLabel.Parent)
+        Assert.Equal(New Point(5, 20), lLabel.Location)
+        Assert.Equal(AnchorStyles.Top Or AnchorStyles.Right, lLabel.Anchor)
+        Assert.Equal(Color.Red.ToArgb, lLabel.ForeColor.ToArgb)
+    End Sub
+
+    <Fact>
     Public Sub UnnamedControlsGetAGeneratedName()
         Dim lPanel As New Panel("<layout><label CAPTION='x'/></layout>", "<doc/>")
         Dim lLabel As Control = lPanel.Control.Controls(0).Controls(0)

@@ -73,6 +73,10 @@ Public Class BExBCHistTextBox
         For lIndex As Integer = lHistory.Length - 1 To 0 Step -1
             If Not Items.Contains(lHistory(lIndex)) Then Items.Insert(0, lHistory(lIndex))
         Next
+        ' FillComboBoxValues, which calls this once the list is filled, has used the InitReg
+        ' marker: it is never shown, and a later read with nothing kept leaves the text as it is.
+        If Text = InitReg Then Text = ""
+        InitReg = ""
     End Sub
 #End Region
 
@@ -87,7 +91,11 @@ Public Class BExBCHistTextBox
     End Property
 
     Public Sub RegGetValue() Implements IBExBCRegSetGet.RegGetValue
-        Text = mReg.GetValue(Text)
+        Dim lValue As String = mReg.GetValue(Text)
+        ' Nothing kept gives the InitReg marker, which a list-only box would drop as no item of
+        ' its list; the box stays editable until FillComboBoxValues sets its style.
+        If lValue = InitReg AndAlso InitReg <> "" Then DropDownStyle = ComboBoxStyle.DropDown
+        Text = lValue
     End Sub
 
     Public Sub RegGetValue(ByVal iRegKeyAppKey As String, ByVal iRegKeyValueKey As String, Optional ByVal iRegMode As BExControlsConst.EnumRegMode = BExControlsConst.EnumRegMode.INITREGMODE) Implements IBExBCRegSetGet.RegGetValue

@@ -76,9 +76,9 @@ Public Class BExConfigurableControl
             If iConfigXMLNode.HasAttribute("BACKGROUNDCOLOR") Then
                 'typealigned conversion
                 If iConfigXMLNode.GetAttribute("BACKGROUNDCOLOR").ToLower.IndexOf("transparent") <> -1 Then
-                    Me.BackColor = Color.Transparent
+                    iParentControl.BackColor = Color.Transparent
                 Else
-                    Me.BackColor = BExTypeConversions.ColorConversion.ParseColor(iConfigXMLNode.GetAttribute("BACKGROUNDCOLOR"))
+                    iParentControl.BackColor = BExTypeConversions.ColorConversion.ParseColor(iConfigXMLNode.GetAttribute("BACKGROUNDCOLOR"))
                 End If
             End If
         Catch ex As Exception
@@ -562,9 +562,9 @@ Public Class BExConfigurableControl
         lReset = BExXMLServices.BExXMLShared.ParseAttrBoolVal(iNode, "@reset", False)
         Try
             ' "%INIT" is the marker set as InitReg on history combo boxes. Whether the list was
-            ' asked to reset or the text is still that marker, the DEFAULT entry is selected, but
-            ' only if one exists.
-            If (lReset Or icmb.Text = "%INIT") And Not (lTextDefaultIndex = -1) Then
+            ' asked to reset or the text taken before is that marker, the DEFAULT entry is
+            ' selected, but only if one exists.
+            If (lReset Or lTextValue = "%INIT") And Not (lTextDefaultIndex = -1) Then
                 icmb.Text = CStr(icmb.Items(lTextDefaultIndex))
                 icmb.SelectedIndex = lTextDefaultIndex
             End If
