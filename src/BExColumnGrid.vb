@@ -284,7 +284,7 @@ Public Class BExColumnGrid
 
         Next
         Try
-            cDGS.HeaderText = el.GetAttribute("CAPTION")
+            If el.HasAttribute("CAPTION") Then cDGS.HeaderText = el.GetAttribute("CAPTION") Else cDGS.HeaderText = cColName
         Catch ex As Exception
             cDGS.HeaderText = cColName
         End Try
@@ -497,7 +497,7 @@ Public Class BExColumnGrid
                     End If
                 End If
             End If
-            If Me.mMode AndAlso m.Msg = 256 Or m.Msg = 257 Or m.Msg = 260 Or m.Msg = 261 Then
+            If Me.mMode AndAlso (m.Msg = 256 Or m.Msg = 257 Or m.Msg = 260 Or m.Msg = 261) Then
                 If (m.LParam.ToInt32 And &HFF0000) = &H500000 Or (m.LParam.ToInt32 And &HFF0000) = &H480000 Then
                     ' Ctrl combinations with these masked values are not processed by the grid.
                     If (Control.ModifierKeys And Keys.Control) <> 0 Then

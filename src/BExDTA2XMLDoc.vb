@@ -64,6 +64,7 @@ Public Class BExDTA2XMLDoc
                         End If
                     End If
                 Next
+                If lXPATH <> String.Empty Then Exit For
             End If
         Next
         Dim lRow As DataRow
@@ -86,8 +87,7 @@ Public Class BExDTA2XMLDoc
                     End If
 
                     If CStr(lDC.ExtendedProperties("XPATHSEPARATOR")) <> String.Empty Then
-                        Dim lCharSeparator As Char = lDC.ExtendedProperties("XPATHSEPARATOR")
-                        Dim lStrArray As String() = lStringValueToSet.Split(lCharSeparator)
+                        Dim lStrArray As String() = lStringValueToSet.Split(New String() {lDC.ExtendedProperties("XPATHSEPARATOR")}, StringSplitOptions.None)
                         Dim lArrXPATH As New ArrayList
                         Dim lCntAssignedXPATHS As Integer = 0
                         For i As Integer = 1 To 100
@@ -181,6 +181,7 @@ Public Class BExDTA2XMLDoc
                         End If
                     End If
                 Next
+                If lXPATH <> String.Empty Then Exit For
             End If
         Next
         Trace.Assert(lXPATH <> String.Empty, "$ no xpath column in grid")

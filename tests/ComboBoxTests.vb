@@ -42,6 +42,12 @@ Public Class ComboBoxTests
         Assert.Equal("CHF", lCombo.Text)
         Assert.Equal(New Object() {"CHF", "EUR", "USD"}, lCombo.Items.Cast(Of Object).ToArray)
         Assert.Equal("CHF", lNext.Value("/doc/@cur"))
+
+        ' On its own, the box takes a value that is not among its items.
+        Dim lBox As New BExBCXPathBoundHistoryComboBox
+        lBox.Items.Add("EUR")
+        lBox.XPathSetXPathRetrieving("@cur", lNext.Data.DocumentElement, Nothing)
+        Assert.Equal("CHF", lBox.Text)
     End Sub
 
     <Fact>
@@ -93,6 +99,12 @@ Public Class ComboBoxTests
         Assert.Equal(1, lText.SelectedIndex)
         lText.SelectedIndex = 0
         Assert.Equal("one", lDoc.DocumentElement.GetAttribute("text"))
+        ' A stored value that is not in the list is shown and kept, not replaced by the last text.
+        lDoc.DocumentElement.SetAttribute("text", "three")
+        lText.XPathSetXPathData(lDoc.DocumentElement, Nothing, True)
+        CType(lText, IBExBCXPathBoundControl).XPathCommitValue()
+        Assert.Equal("three", lText.Text)
+        Assert.Equal("three", lDoc.DocumentElement.GetAttribute("text"))
 
         Dim lKey As New BExBCXPathBoundDropDownBox2
         Dim lEntries As New BExBCDTS.F4VALUEKEYCAPTIONDataTable

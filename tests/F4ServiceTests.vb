@@ -28,14 +28,20 @@ Public Class F4ServiceTests
         Assert.Equal("x", lPanel.Find("f").Text)
         Assert.True(lPanel.Control.ValidateInput())
         Assert.Equal("<d f=""x""><unset v="""" /></d>", lPanel.Data.OuterXml)
+
+        ' Bound anew, the box reads the document's value before it writes anything.
+        Dim lF4 As BExBCXPathBoundTextBoxF4 = lPanel.Find("f")
+        lF4.XPathSetXPathRetrieving("/d/unset/@v", lPanel.Data.DocumentElement, Nothing)
+        Assert.Equal("", lF4.Text)
+        Assert.Equal("<d f=""x""><unset v="""" /></d>", lPanel.Data.OuterXml)
     End Sub
 
     <Fact>
     Public Sub TextF4JoinsAndSplitsItsWritablePaths()
-        Dim lPanel As New Panel("<layout><textf4 NAME='s' XPATHSEPARATOR=';' XPATH1='/doc/a/@v' XPATH2='/doc/b/@v' XPATH2TYPE='READONLY' XPATH3='/doc/c/@v'/></layout>",
+        Dim lPanel As New Panel("<layout><textf4 NAME='s' XPATHSEPARATOR='; ' XPATH1='/doc/a/@v' XPATH2='/doc/b/@v' XPATH2TYPE='READONLY' XPATH3='/doc/c/@v'/></layout>",
                                 "<doc><a v='1'/><b v='2'/><c v='3'/></doc>")
-        Assert.Equal("1;3", lPanel.Find("s").Text)
-        lPanel.Find("s").Text = "x;y"
+        Assert.Equal("1; 3", lPanel.Find("s").Text)
+        lPanel.Find("s").Text = "x; y"
         Assert.Equal("<doc><a v=""x"" /><b v=""2"" /><c v=""y"" /></doc>", lPanel.Data.OuterXml)
     End Sub
 

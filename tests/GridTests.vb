@@ -43,6 +43,17 @@ Public Class GridTests
         ' Cells whose node is missing load their column's default; a null cell writes nothing.
         Assert.Equal("<doc><rows><row name=""third"" count=""1"" flag=""X"" unit=""PC""><a value=""x"" /><b value=""y"" /></row>" &
                      "<row name=""n"" unit=""PC"" count=""1"" flag=""X""><a value=""NULL"" /><b value=""NULL"" /></row></rows></doc>", lPanel.Data.OuterXml)
+
+        ' Rows may come from numbered paths alone, joined by a separator of more than one character.
+        Dim lNumbered As New Panel("<layout><grid NAME='g'><column NAME='pair' XPATHSEPARATOR=', ' XPATH1='/doc/rows/row[$ROWINDEX]/a' " &
+                                   "XPATH2='/doc/rows/row[$ROWINDEX]/b'/><column NAME='note'/></grid></layout>", cData)
+        lTable = CType(lNumbered.Find("g"), BExColumnGrid).DataTable
+        Assert.Equal("1, 2", lTable.Rows(0)("pair"))
+        lTable.Rows(0)("pair") = "x, y"
+        lTable.Rows(2).Delete()
+        Assert.True(lNumbered.Control.ValidateInput())
+        Assert.Equal("<doc><rows><row name=""first"" count=""5"" flag="""" unit=""KG""><a value=""x"" /><b value=""y"" /></row>" &
+                     "<row name=""second"" unit=""PC""><a value=""NULL"" /><b value=""NULL"" /></row></rows></doc>", lNumbered.Data.OuterXml)
     End Sub
 
     Private Shared Sub Press(ByVal iControl As Control, ByVal iKey As Keys)

@@ -83,11 +83,15 @@ Public Class InputControlTests
     <Fact>
     Public Sub LayoutPlacesSizesAnchorsAndColoursTheControls()
         Dim lPicture As String = IO.Path.GetTempFileName
+        Dim lGroupPicture As String = IO.Path.GetTempFileName
         Using lBitmap As New Bitmap(4, 3)
             lBitmap.Save(lPicture)
         End Using
+        Using lBitmap As New Bitmap(2, 5)
+            lBitmap.Save(lGroupPicture)
+        End Using
         Dim lPanel As New Panel("<panel WIDTH='300' HEIGHT='200' BACKGROUNDCOLOR='#203040' PICTURE='" & lPicture & "'>" &
-                                "<group NAME='g' GROUP='Address' LEFT='10' TOP='60' WIDTH='200' HEIGHT='100' BACKGROUNDCOLOR='#00FF00'>" &
+                                "<group NAME='g' GROUP='Address' LEFT='10' TOP='60' WIDTH='200' HEIGHT='100' BACKGROUNDCOLOR='#00FF00' PICTURE='" & lGroupPicture & "'>" &
                                 "<label NAME='l' CAPTION='inner' LEFT='5' TOP='20' COLOR='Red' ANCHOR='TR'/></group></panel>", "<d/>")
         Assert.Equal(ColorTranslator.FromHtml("#203040").ToArgb, lPanel.Control.BackColor.ToArgb)
         Assert.Equal(New Size(300, 200), lPanel.Control.Size)
@@ -95,6 +99,7 @@ Public Class InputControlTests
         Dim lGroup As Control = lPanel.Find("g")
         Assert.Equal(New Rectangle(10, 60, 200, 100), lGroup.Bounds)
         Assert.Equal(Color.Lime.ToArgb, lGroup.BackColor.ToArgb)
+        Assert.Equal(New Size(2, 5), lGroup.BackgroundImage.Size)
         Dim lLabel As Control = lPanel.Find("l")
         Assert.Same(lGroup, lLabel.Parent)
         Assert.Equal(New Point(5, 20), lLabel.Location)
@@ -119,6 +124,8 @@ Public Class InputControlTests
         Assert.Equal("Q1", lQUQV.txtQueryName.Text)
         Assert.Equal("C1", lQUQV.txtCubeName.Text)
 
+        lQUQV.txtQueryName.Text = "Q2"
+        Assert.Equal("Q2", lPanel.Value("/doc/cmd/bi:param[@name='QUERY']/@value"))
         lQUQV.txtQueryName.Text = " "
         Assert.False(lQUQV.ValidateInput())
 

@@ -44,10 +44,10 @@ Public Class BExConfigurableControl
         Dim lSize As New System.Drawing.Size(0, 0)  'size of extra border
         Dim lXMLNode As System.Xml.XmlElement
         Dim lNewControl As System.Windows.Forms.Control
-        ' Removes the existing content so that a repeated call rebuilds the layout instead of
-        ' appending to it. A group's own call leaves what stands already.
+        ' Removes and disposes the existing content so that a repeated call rebuilds the layout
+        ' instead of appending to it. A group's own call leaves what stands already.
         While iParentControl Is Nothing AndAlso Me.PictureBox1.Controls.Count > 0
-            Me.PictureBox1.Controls.RemoveAt(0)
+            Me.PictureBox1.Controls(0).Dispose()
         End While
         ' Without an explicit parent, new controls go into PictureBox1, not into the user control.
         ' PictureBox1 is anchored on all four sides, so it follows the panel's size.
@@ -64,10 +64,11 @@ Public Class BExConfigurableControl
         If iConfigXMLNode.HasAttribute("PICTURE") Then
             Try
                 ' If the picture fails to load, the image is cleared, the error is traced and
-                ' building continues.
-                Me.PictureBox1.Image = New System.Drawing.Bitmap(BExFileServices.ResolveBWURNSafe(iConfigXMLNode.GetAttribute("PICTURE")))
+                ' building continues. A group's picture goes to the group box, not to the panel.
+                Dim lPicture As New System.Drawing.Bitmap(BExFileServices.ResolveBWURNSafe(iConfigXMLNode.GetAttribute("PICTURE")))
+                If iParentControl Is Me Then Me.PictureBox1.Image = lPicture Else iParentControl.BackgroundImage = lPicture
             Catch ex As Exception
-                Me.PictureBox1.Image = Nothing
+                If iParentControl Is Me Then Me.PictureBox1.Image = Nothing Else iParentControl.BackgroundImage = Nothing
                 BExTrace.WriteException("$ Attempt to load : " & iConfigXMLNode.GetAttribute("PICTURE") & " failed!", ex, System.Diagnostics.TraceLevel.Error)
             End Try
         End If

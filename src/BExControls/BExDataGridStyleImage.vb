@@ -96,9 +96,10 @@ Public Class BExDataGridStyleImage : Inherits DataGridColumnStyle
         If DataGridTableStyle.DataGrid.CurrentRowIndex = rowNum Then
             g.FillRectangle(Brushes.GhostWhite, rect)
 
-            ' DrawRectangle covers Width + 1 pixels, so narrowing by one keeps the YellowGreen
-            ' border of the current row inside the cell bounds.
+            ' DrawRectangle covers Width + 1 and Height + 1 pixels, so narrowing both by one keeps
+            ' the YellowGreen border of the current row inside the cell bounds.
             rect.Width -= 1
+            rect.Height -= 1
 
             If tInt >= 0 Then
                 If Not mImageList Is Nothing Then

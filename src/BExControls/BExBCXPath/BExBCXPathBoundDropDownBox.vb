@@ -114,6 +114,9 @@ Namespace BExControls.BExBCXPath
                 ' A path without a value shows as an empty text.
                 Me.Text = ""
             Else
+                ' A list-only box shows only its items, so a value that is not among them is added
+                ' to a list of its own (a bound list belongs to its data source).
+                If DataSource Is Nothing AndAlso FindStringExact(CStr(oXPathValue)) < 0 Then Items.Add(CStr(oXPathValue))
                 Me.Text = CStr(oXPathValue)
             End If
         End Sub

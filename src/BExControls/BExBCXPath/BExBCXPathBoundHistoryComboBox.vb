@@ -16,7 +16,7 @@ Namespace BExControls.BExBCXPath
         Protected oXPATH As String = ""
 
         Sub New()
-            DropDownStyle = ComboBoxStyle.DropDownList
+            DropDownStyle = ComboBoxStyle.DropDown
         End Sub
 
         Public Shadows Property XPathRootNode() As XmlElement

@@ -110,6 +110,8 @@ Public Class BExBCXPathBoundQUQV
 
         End If
 
+        If Not mRetrieving Then If Me.ValidateInput = True Then Me.XPathCommitValue()
+
     End Sub
     Private Sub txtCubeName_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtCubeName.TextChanged
 

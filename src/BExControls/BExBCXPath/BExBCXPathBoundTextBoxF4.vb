@@ -70,7 +70,11 @@ Namespace BExControls.BExBCXPath
         Public Sub XPathSetXPathRetrieving(ByVal iXPath As String, _
                                              ByVal iRootNode As XmlElement, _
                                              ByVal iNSMGR As XmlNamespaceManager) Implements IBExBCXPathBoundControl.XPathSetXPathRetrieving
-            XPathSetXPath(iXPath, iRootNode, iNSMGR)
+            ' The path is set without the XPath setter's commit, so the document's value is read
+            ' before the current text could overwrite it.
+            XPathNSMgr = iNSMGR
+            XPathRootNode = iRootNode
+            oXPATH = iXPath
             XPathRetrieveValue()
         End Sub
 
@@ -256,15 +260,15 @@ Namespace BExControls.BExBCXPath
                     If Not oRootNode Is Nothing Then
                         Dim strVal As String = Me.Text
                         'we use the node
-                        Dim strXPathSeparator As Char = Nothing
+                        Dim strXPathSeparator As String = Nothing
                         If Not mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR") Is Nothing Then
-                            ' Only the first character of the attribute is kept for splitting,
-                            ' while retrieval joins with the whole attribute string.
-                            strXPathSeparator = CChar(mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR").Value)
+                            ' The text is split on the whole attribute string, which retrieval
+                            ' joins with.
+                            strXPathSeparator = mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR").Value
                         End If
                         If Not mMyNode.Attributes.GetNamedItem("XPATHSEPARATOR") Is Nothing AndAlso strXPathSeparator <> String.Empty Then
                             'we split the text accordingly and set all XPATH not READONLY
-                            Dim sVal() As String = strVal.Split(New Char() {strXPathSeparator})
+                            Dim sVal() As String = strVal.Split(New String() {strXPathSeparator}, StringSplitOptions.None)
                             Dim oXPathsClean As New ArrayList
                             Dim strXPathValueCount As Integer = 0
                             For i As Integer = 1 To 100
