@@ -184,11 +184,8 @@ Public Class BExColumnGrid
             Case "F4TEXT"
                 cDGS = New BExDataGridStyleF4Help()
                 'add F4-dialog call
-                Dim objectFromF4Service As Object = com.sap.bi.et.common.F4Service.F4DefaultServiceProvider.DefInstance.ObtainF4Service(el, GetType(com.sap.bi.et.common.F4Service.IF_F4StandardInterfaces.F4DialogReturnValueService))
-                Dim f4helpService As com.sap.bi.et.common.F4Service.IF_F4StandardInterfaces.F4DialogReturnValueService
                 ' CType lets Nothing through but throws if the returned service has another type.
-                f4helpService = CType(objectFromF4Service, com.sap.bi.et.common.F4Service.IF_F4StandardInterfaces.F4DialogReturnValueService)
-                CType(cDGS, BExDataGridStyleF4Help).F4DialogRequest = f4helpService
+                CType(cDGS, BExDataGridStyleF4Help).F4DialogRequest = CType(F4Service.F4DefaultServiceProvider.DefInstance.ObtainF4Service(el, GetType(F4Service.IF_F4StandardInterfaces.F4DialogReturnValueService)), F4Service.IF_F4StandardInterfaces.F4DialogReturnValueService)
                 cDCO = New BExDataColumn(cColName, GetType(String))
                 CType(cDGS, BExDataGridStyleF4Help).Column = cDCO
 
@@ -418,14 +415,12 @@ Public Class BExColumnGrid
         Try
             mdcoNumberCol.DefaultValue = VisibleRowCount() + 1
             BExTrace.WriteLine("Renumber: Set Default to " & CType(mdcoNumberCol.DefaultValue, Integer).ToString())
-            Dim trc As Integer = 0
             For Each lRow In mDta.Rows
                 If iAction = DataRowAction.Delete AndAlso lRow Is iRow Then
                 Else
                     If lRow.RowState <> DataRowState.Deleted AndAlso lRow.RowState <> DataRowState.Detached Then ivrc += 1
                 End If
                 If lRow.RowState <> DataRowState.Deleted AndAlso lRow.RowState <> DataRowState.Detached Then lRow(cNumberColName) = ivrc
-                trc += 1
             Next
         Catch ex As Exception
         End Try
@@ -434,14 +429,12 @@ Public Class BExColumnGrid
 
     Private Function VisibleRowCount() As Integer
         Dim ivrc As Integer = 0
-        Dim irc As Integer = 0
         ' If an exception occurs, nothing is returned explicitly, so the function yields 0, the
         ' Integer default.
         Try
             Dim lRow As DataRow
             For Each lRow In mDta.Rows
                 If Not lRow.RowState = DataRowState.Deleted And Not lRow.RowState = DataRowState.Detached Then ivrc += 1
-                irc += 1
             Next
             Return ivrc
         Catch ex As Exception

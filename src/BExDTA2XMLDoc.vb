@@ -102,8 +102,6 @@ Public Class BExDTA2XMLDoc
                                 End If
                             End If
                         Next
-                        If lCntAssignedXPATHS <> lStrArray.Length Then
-                        End If
                         Dim lCntAssigned As Integer = 0
                         ' Split parts go in order to the writable numbered XPaths, and surplus on
                         ' either side is ignored. "a;b;c" with two writable paths writes "a" and
@@ -292,7 +290,6 @@ Public Class BExDTA2XMLDoc
             ' Marks the loaded rows Unchanged. Any exception here is swallowed.
             iDta.AcceptChanges()
         Catch ex As Exception
-            Dim lEx As Exception = ex
         End Try
     End Sub
 
@@ -317,7 +314,6 @@ Public Class BExDTA2XMLDoc
                 Return iVal
             End If
         Catch ex As Exception
-            Dim lEx As Exception = ex
             Return Convert.DBNull
         End Try
 

@@ -19,8 +19,6 @@ Public Class BExConfigurableControl
     End Sub
 
     Public Sub Init(ByVal iConfigXMLNode As System.Xml.XmlElement, ByVal iDataParentNode As System.Xml.XmlElement, ByVal iClearNonpresent As Boolean, ByVal iDataNSMgr As System.Xml.XmlNamespaceManager, Optional ByVal iParentControl As System.Windows.Forms.Control = Nothing, Optional ByVal iArgs As Hashtable = Nothing)
-        Dim lSize As New System.Drawing.Size(0, 0)
-
         ' Controls must exist before InitData runs, since data is applied only to controls already
         ' in PictureBox1.
         Me.CreateControls(iConfigXMLNode, iArgs, iParentControl)
@@ -41,7 +39,6 @@ Public Class BExConfigurableControl
     End Sub
 
     Public Sub CreateControls(ByVal iConfigXMLNode As System.Xml.XmlElement, ByVal iArgs As Hashtable, Optional ByVal iParentControl As System.Windows.Forms.Control = Nothing)
-        Dim lSize As New System.Drawing.Size(0, 0)  'size of extra border
         Dim lXMLNode As System.Xml.XmlElement
         Dim lNewControl As System.Windows.Forms.Control
         ' Removes and disposes the existing content so that a repeated call rebuilds the layout
@@ -338,7 +335,7 @@ Public Class BExConfigurableControl
                     End If
                 End If
 
-                Me.FillComboBoxValues(lBCXPathBoundHistoryComboBox, iNode)
+                FillComboBoxValues(lBCXPathBoundHistoryComboBox, iNode)
                 lCC = lBCXPathBoundHistoryComboBox
             Case Else
                 BExTrace.WriteExceptionADMIN("$ Unknown Type: " & iNode.OuterXml, New Exception("Unknown type"))

@@ -31,9 +31,6 @@ Public Class BExDataGridStyleImage : Inherits DataGridColumnStyle
         If Not isEditing Then Return True
 
         isEditing = False
-        Try
-        Catch
-        End Try
 
         Invalidate()
         Return True
@@ -47,9 +44,6 @@ Public Class BExDataGridStyleImage : Inherits DataGridColumnStyle
                                 ByVal cellIsVisible As Boolean)
         Dim Str As String
         Str = GetColumnValueAtRow(source, rowNum) & ""
-
-        If cellIsVisible Then
-        End If
     End Sub
 
     Protected Overrides Function GetMinimumHeight() As Integer

@@ -125,14 +125,7 @@ Public Class BExBCXPathBoundQUQV
         Me.rbtQuery.Checked = True
 
         'Open Object Chooser
-        Dim OldValue As String,
-        oRef As Object(),
-        oOpdiObject As String
-
-        oOpdiObject = " "
-
-        OldValue = " "
-
+        Dim oRef As Object()
 
         ' With no F4 service set, event handlers fill the text boxes themselves. oRef then stays
         ' Nothing and the check below leaves the fields unchanged.
@@ -157,13 +150,9 @@ Public Class BExBCXPathBoundQUQV
         Me.rbtView.Checked = True
 
         'Open Object Chooser
-        Dim OldValue As String
-
-        OldValue = " "
-
         ' The field is set to a single space, so the dialog or event receives " " rather than the
         ' previous view name.
-        Me.txtViewName.Text = OldValue
+        Me.txtViewName.Text = " "
 
         If Me.F4DialogRequestQV Is Nothing Then
             RaiseEvent StartF4QV(Me, Me.txtViewName)

@@ -297,7 +297,7 @@ Namespace BExControls.BExBCXPath
                             ' Only min(writable paths, segments) values are written. For example,
                             ' with 3 writable paths, "x;y" writes the first two and leaves the
                             ' third untouched, and "x;y;z;w" drops "w".
-                            iXPathValCount = CInt(Math.Min(strXPathValueCount, sVal.Length))
+                            iXPathValCount = Math.Min(strXPathValueCount, sVal.Length)
                             For i As Integer = 0 To iXPathValCount - 1
                                 Dim iXPath As String = CStr(oXPathsClean.Item(i))
                                 Dim iVal As String = CStr(sVal.GetValue(i))
