@@ -62,7 +62,7 @@ Public Class BExColumnGrid
         mDTS = New DataGridTableStyle(False)
 
         Dim inode As XmlElement
-        Dim mstrName As String = mConfigNode.GetAttribute("NAME")
+        Dim lTableName As String = mConfigNode.GetAttribute("NAME")
 
 
         mDta = New DataTable(mConfigNode.GetAttribute("NAME"))
@@ -99,7 +99,7 @@ Public Class BExColumnGrid
         Next
         ' The style only applies to the table whose name equals this MappingName. Both come from
         ' NAME.
-        mDTS.MappingName = mstrName
+        mDTS.MappingName = lTableName
         DataGrid1.EndInit()
         mGridInitialized = True
     End Sub

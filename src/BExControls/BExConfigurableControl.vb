@@ -458,7 +458,7 @@ Public Class BExConfigurableControl
         ' a key/caption row; if not, the combo gets plain key strings.
         If (Not (lHelpEntryAttributes Is Nothing)) AndAlso lHelpEntryAttributes.HasAttribute(cATTR_caption) Then
             'Helpentries found; GUI with captions
-            Dim lF4F4VALUECAPTION As New BExBCDTS.F4VALUEKEYCAPTIONDataTable()
+            Dim lF4VALUEKEYCAPTION As New BExBCDTS.F4VALUEKEYCAPTIONDataTable()
             Dim lCount As Integer = 0
             For Each lChildNode As System.Xml.XmlNode In iNode.ChildNodes
                 If TypeOf lChildNode Is System.Xml.XmlElement Then
@@ -477,21 +477,21 @@ Public Class BExConfigurableControl
                             lCaption = lValueKey
                         End If
                         If lValueKey <> String.Empty Then
-                            lF4F4VALUECAPTION.AddF4VALUEKEYCAPTIONRow(lCount, lValueKey, lCaption)
+                            lF4VALUEKEYCAPTION.AddF4VALUEKEYCAPTIONRow(lCount, lValueKey, lCaption)
                         End If
                     End If
                 End If
             Next
-            lF4F4VALUECAPTION.AcceptChanges()
+            lF4VALUEKEYCAPTION.AcceptChanges()
             ' Items are cleared before DataSource is assigned, because a bound ComboBox cannot
             ' hold its own items as well.
             iComboBox.Items.Clear()   'shouldn't be needed but to be on the save side...
             iComboBox.BeginUpdate()
-            Dim myBindingSource As New System.Data.DataView(lF4F4VALUECAPTION)
-            iComboBox.DataSource = myBindingSource
-            iComboBox.ValueMember = lF4F4VALUECAPTION.VALUEKEYColumn.ColumnName
-            iComboBox.DisplayMember = lF4F4VALUECAPTION.CAPTIONColumn.ColumnName
-            iComboBox.DataSource = myBindingSource
+            Dim lDataView As New System.Data.DataView(lF4VALUEKEYCAPTION)
+            iComboBox.DataSource = lDataView
+            iComboBox.ValueMember = lF4VALUEKEYCAPTION.VALUEKEYColumn.ColumnName
+            iComboBox.DisplayMember = lF4VALUEKEYCAPTION.CAPTIONColumn.ColumnName
+            iComboBox.DataSource = lDataView
             iComboBox.EndUpdate()
             Return
         End If

@@ -73,15 +73,15 @@ Public Class BExDataGridStyleImage : Inherits DataGridColumnStyle
                                   ByVal source As CurrencyManager, _
                                   ByVal rowNum As Integer, _
                                   ByVal alignToRight As Boolean)
-        Dim tobj As Object
-        Dim tInt As Integer
+        Dim lCellValue As Object
+        Dim lImageIndex As Integer
 
-        tobj = GetColumnValueAtRow(source, rowNum)
-        tInt = -1
-        If tobj IsNot DBNull.Value Then
+        lCellValue = GetColumnValueAtRow(source, rowNum)
+        lImageIndex = -1
+        If lCellValue IsNot DBNull.Value Then
             ' Relies on implicit conversion of the cell value to Integer. A DBNull cell keeps -1,
             ' so no image is drawn.
-            tInt = tobj
+            lImageIndex = lCellValue
         End If
         Dim rect As Rectangle
 
@@ -95,12 +95,12 @@ Public Class BExDataGridStyleImage : Inherits DataGridColumnStyle
             rect.Width -= 1
             rect.Height -= 1
 
-            If tInt >= 0 Then
+            If lImageIndex >= 0 Then
                 If Not mImageList Is Nothing Then
-                    If tInt < mImageList.Images.Count Then
+                    If lImageIndex < mImageList.Images.Count Then
                         ' The image is drawn unscaled at the cell's top-left corner, so anything
                         ' beyond the cell is clipped or overlaps.
-                        g.DrawImage(mImageList.Images.Item(tInt), bounds.X, bounds.Y)
+                        g.DrawImage(mImageList.Images.Item(lImageIndex), bounds.X, bounds.Y)
                     End If
                 End If
             End If
@@ -110,10 +110,10 @@ Public Class BExDataGridStyleImage : Inherits DataGridColumnStyle
             g.FillRectangle(Brushes.GhostWhite, rect)
             rect.Offset(0, 2)
             rect.Height -= 2
-            If tInt >= 0 Then
+            If lImageIndex >= 0 Then
                 If Not mImageList Is Nothing Then
-                    If tInt < mImageList.Images.Count Then
-                        g.DrawImage(mImageList.Images.Item(tInt), bounds.X, bounds.Y)
+                    If lImageIndex < mImageList.Images.Count Then
+                        g.DrawImage(mImageList.Images.Item(lImageIndex), bounds.X, bounds.Y)
                     End If
                 End If
             End If

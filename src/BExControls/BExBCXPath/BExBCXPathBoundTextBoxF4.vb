@@ -270,7 +270,7 @@ Namespace BExControls.BExBCXPath
                             'we split the text accordingly and set all XPATH not READONLY
                             Dim sVal() As String = strVal.Split(New String() {strXPathSeparator}, StringSplitOptions.None)
                             Dim oXPathsClean As New ArrayList
-                            Dim strXPathValueCount As Integer = 0
+                            Dim iXPathsCleanCount As Integer = 0
                             For i As Integer = 1 To 100
                                 If mMyNode.Attributes.GetNamedItem("XPATH" & i.ToString) Is Nothing Then
                                     Exit For
@@ -288,7 +288,7 @@ Namespace BExControls.BExBCXPath
                                 ' This skips READONLY paths exactly as retrieval does, so
                                 ' positions match.
                                 If iXPathType Is Nothing OrElse iXPathType <> "READONLY" Then
-                                    strXPathValueCount += 1
+                                    iXPathsCleanCount += 1
                                     oXPathsClean.Add(iXPath)
                                 End If
                             Next
@@ -297,7 +297,7 @@ Namespace BExControls.BExBCXPath
                             ' Only min(writable paths, segments) values are written. For example,
                             ' with 3 writable paths, "x;y" writes the first two and leaves the
                             ' third untouched, and "x;y;z;w" drops "w".
-                            iXPathValCount = Math.Min(strXPathValueCount, sVal.Length)
+                            iXPathValCount = Math.Min(iXPathsCleanCount, sVal.Length)
                             For i As Integer = 0 To iXPathValCount - 1
                                 Dim iXPath As String = CStr(oXPathsClean.Item(i))
                                 Dim iVal As String = CStr(sVal.GetValue(i))
@@ -326,7 +326,7 @@ Namespace BExControls.BExBCXPath
         ''' Without an F4DialogRequest delegate, a StartF4 handler gets the inner text box to fill
         ''' in itself. In both cases the inner box then saves its value to the registry.
         ''' </summary>
-        Private Sub btnOpenBWView_Click(ByVal sender As System.Object, _
+        Private Sub btnMore_Click(ByVal sender As System.Object, _
                                         ByVal e As System.EventArgs) Handles btnMore.Click
             If F4DialogRequest Is Nothing Then
                 RaiseEvent StartF4(Me, txtValue)
