@@ -324,7 +324,7 @@ Public Class BExColumnGrid
         End If
     End Sub
     Private Sub DataGrid1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DataGrid1.KeyDown
-        If e.KeyData = Windows.Forms.Keys.Space OrElse e.KeyCode = Windows.Forms.Keys.Space OrElse e.KeyValue = 32 Then
+        If e.KeyData = Windows.Forms.Keys.Space OrElse e.KeyCode = Windows.Forms.Keys.Space OrElse e.KeyValue = Windows.Forms.Keys.Space Then
             If DataGrid1.CurrentCell.ColumnNumber >= 0 Then
                 ' Space in a cell whose column style implements IFocusCell calls that style's
                 ' SetFocus.

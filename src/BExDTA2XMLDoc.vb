@@ -194,8 +194,8 @@ Public Class BExDTA2XMLDoc
             Dim lRowToAdd As DataRow = iDta.NewRow
             For Each lDC In iDta.Columns
 
-                ' "__NR__" receives the 1-based row position rather than an XML value.
-                If lDC.ColumnName = "__NR__" Then
+                ' The number column receives the 1-based row position rather than an XML value.
+                If lDC.ColumnName = BExColumnGrid.cNumberColName Then
                     lRowToAdd(lDC.Ordinal) = lRowCounter
                 Else
                     Dim lXPATHSep As String = lDC.ExtendedProperties("XPATHSEPARATOR")
