@@ -217,22 +217,22 @@ Public Class BExDTA2XMLDoc
                                 Trace.Assert(lStrXPATH.IndexOf("[" & cROWINDEX & "]") > 0)
                                 ' The part after "[$ROWINDEX]/" is evaluated relative to the
                                 ' current row element. "/doc/row[$ROWINDEX]/@id" becomes "@id".
-                                Dim lXPathFirstValue2Test As String = lStrXPATH.Substring(lStrXPATH.IndexOf("[" & cROWINDEX & "]") + ("[" & cROWINDEX & "]" & "/").Length)
-                                Dim lFoundNode2 As XmlNode = lXMLElement.SelectSingleNode(lXPathFirstValue2Test, iNSMgr)
+                                Dim lRowRelativeXPath As String = lStrXPATH.Substring(lStrXPATH.IndexOf("[" & cROWINDEX & "]") + ("[" & cROWINDEX & "]" & "/").Length)
+                                Dim lFoundNode2 As XmlNode = lXMLElement.SelectSingleNode(lRowRelativeXPath, iNSMgr)
                                 If lFoundNode2 Is Nothing Then
                                 Else
                                     If (TypeOf lFoundNode2 Is XmlAttribute) Then
-                                        Dim lAttr2Test As XmlAttribute = CType(lFoundNode2, XmlAttribute)
-                                        lValue2AddInit = lAttr2Test.Value
+                                        Dim lAttr As XmlAttribute = CType(lFoundNode2, XmlAttribute)
+                                        lValue2AddInit = lAttr.Value
                                     Else
-                                        Dim lAttr2Test As XmlElement = CType(lFoundNode2, XmlElement)
+                                        Dim lElement As XmlElement = CType(lFoundNode2, XmlElement)
                                         ' Element nodes supply their "value" attribute, which is
                                         ' empty when absent.
-                                        lValue2AddInit = lAttr2Test.GetAttribute("value")
+                                        lValue2AddInit = lElement.GetAttribute("value")
                                     End If
                                 End If
                                 lCntAssignedXPATHS = i
-                                lArrXPATH.Add(lXPathFirstValue2Test)
+                                lArrXPATH.Add(lRowRelativeXPath)
                                 lStrArray.Add(lValue2AddInit)
                             End If
                         Next
@@ -254,13 +254,13 @@ Public Class BExDTA2XMLDoc
                         If lColXPath = String.Empty Then
                             lRowToAdd(lDC.Ordinal) = Convert.DBNull
                         Else
-                            Dim lXPathFirstValue2Test As String
+                            Dim lRowRelativeXPath As String
                             ' this is sample xpathfirstvalue
                             ' xd>grid_view[$ROWINDEX]/articles[$ROWINDEX]
                             ' we will look up the article xpath
                             Trace.Assert(lColXPath.IndexOf("[" & cROWINDEX & "]") > 0)
-                            lXPathFirstValue2Test = lColXPath.Substring(lColXPath.IndexOf("[" & cROWINDEX & "]") + ("[" & cROWINDEX & "]" & "/").Length)
-                            Dim lFoundNode As XmlNode = lXMLElement.SelectSingleNode(lXPathFirstValue2Test, iNSMgr)
+                            lRowRelativeXPath = lColXPath.Substring(lColXPath.IndexOf("[" & cROWINDEX & "]") + ("[" & cROWINDEX & "]" & "/").Length)
+                            Dim lFoundNode As XmlNode = lXMLElement.SelectSingleNode(lRowRelativeXPath, iNSMgr)
                             ' When the node is missing, the cell keeps the column default from
                             ' NewRow.
                             If lFoundNode Is Nothing Then
@@ -271,8 +271,8 @@ Public Class BExDTA2XMLDoc
                                 Dim lAttr As XmlAttribute = CType(lFoundNode, XmlAttribute)
                                 lValue = lAttr.Value
                             Else
-                                Dim lAttr As XmlElement = CType(lFoundNode, XmlElement)
-                                lValue = lAttr.GetAttribute("value")
+                                Dim lElement As XmlElement = CType(lFoundNode, XmlElement)
+                                lValue = lElement.GetAttribute("value")
                             End If
 
                             lRowToAdd(lDC.Ordinal) = ParseType(lDC.DataType, lValue)
